@@ -1,0 +1,35 @@
+''' <summary>
+''' Drives the running site like a browser: keeps cookies and does not follow redirects, so a
+''' test sees each one. The site's address comes from STEP2_URL (run.sh sets it).
+''' </summary>
+Public Class Browser
+    Public Shared ReadOnly Property SiteUrl As String = If(Environment.GetEnvironmentVariable("STEP2_URL"), "http://127.0.0.1:8080")
+    Public Const Step2Path As String = "/mobile/Obsalia/user/step2.aspx"
+
+    Private ReadOnly client As New Net.Http.HttpClient(New Net.Http.HttpClientHandler With {.AllowAutoRedirect = False, .CookieContainer = New Net.CookieContainer()}) With {.BaseAddress = New Uri(SiteUrl)}
+
+    ''' <summary>The last page's HTML.</summary>
+    Public Property Html As String
+
+    Public Function [Get](path As String) As Net.Http.HttpResponseMessage
+        Dim response = Me.client.GetAsync(path).Result
+        Me.Html = response.Content.ReadAsStringAsync().Result
+        Return response
+    End Function
+
+    ''' <summary>Signs the name in through the sign-in page and opens step 2.</summary>
+    Public Shared Function SignedIn(Optional name As String = "testuser") As Browser
+        Dim browser As New Browser()
+        Dim form As New Net.Http.FormUrlEncodedContent(New Dictionary(Of String, String) From {{"UserName", name}})
+        Dim response = browser.client.PostAsync("/mobile/Obsalia/Login.aspx?ReturnUrl=" & Uri.EscapeDataString(Step2Path), form).Result
+        Assert.Equal(Step2Path, response.Headers.Location.OriginalString)
+        Assert.Equal(Net.HttpStatusCode.OK, browser.Get(Step2Path).StatusCode)
+        Return browser
+    End Function
+
+    ''' <summary>The texts of a dropdown list's options, in order.</summary>
+    Public Function Options(listID As String) As List(Of String)
+        Dim list = Text.RegularExpressions.Regex.Match(Me.Html, "<select name=""" & listID & """.*?</select>", Text.RegularExpressions.RegexOptions.Singleline).Value
+        Return Text.RegularExpressions.Regex.Matches(list, "<option[^>]*>([^<]*)</option>").Select(Function(m) Net.WebUtility.HtmlDecode(m.Groups(1).Value)).ToList()
+    End Function
+End Class
