@@ -10,7 +10,9 @@ site="$root/src"
 web_port=8080 fastcgi_port=9000 mail_port=2525
 
 packages="mono-fastcgi-server4 mono-mcs nginx-light libmono-system-web-extensions4.0-cil libmono-sqlite4.0-cil sqlite3 python3-aiosmtpd"
-missing=$(for p in $packages; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done)
+missing=$(for p in $packages; do
+    [ "$(dpkg-query -W -f='${Status}' "$p" 2>/dev/null)" = "install ok installed" ] || echo "$p"
+done)
 if [ -n "$missing" ]; then
     apt-get update -qq
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $missing >/dev/null
