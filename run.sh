@@ -55,7 +55,7 @@ http {
 }
 CONF
 
-/usr/bin/python3 -m aiosmtpd -n -l "127.0.0.1:$mail_port" > "$run/mail.log" 2>&1 &
+/usr/bin/python3 -u -m aiosmtpd -n -l "127.0.0.1:$mail_port" > "$run/mail.log" 2>&1 &
 pids+=($!)
 fastcgi-mono-server4 /applications=/:"$site" /socket=tcp:127.0.0.1:$fastcgi_port > "$run/fastcgi.log" 2>&1 &
 pids+=($!)
