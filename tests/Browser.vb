@@ -27,6 +27,34 @@ Public Class Browser
         Return browser
     End Function
 
+    ''' <summary>
+    ''' Posts the last page's form back to step 2 as a browser does: its hidden and text fields,
+    ''' checked radio buttons and each list's selected (else first) option, with __EVENTTARGET set
+    ''' to target and the given "name=value" fields put over them.
+    ''' </summary>
+    Public Sub PostBack(target As String, ParamArray fields() As String)
+        Dim form As New Dictionary(Of String, String)
+        For Each input As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(Me.Html, "<input [^>]*>")
+            Dim attributes = Text.RegularExpressions.Regex.Matches(input.Value, "(\w+)=""([^""]*)""").ToDictionary(Function(a) a.Groups(1).Value, Function(a) Net.WebUtility.HtmlDecode(a.Groups(2).Value))
+            If attributes.ContainsKey("name") AndAlso (attributes.ContainsKey("checked") OrElse {"hidden", "text"}.Contains(attributes.GetValueOrDefault("type"))) Then
+                form(attributes("name")) = If(attributes.GetValueOrDefault("value"), "")
+            End If
+        Next
+        For Each list As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(Me.Html, "<select name=""([^""]+)"".*?</select>", Text.RegularExpressions.RegexOptions.Singleline)
+            Dim chosen = Text.RegularExpressions.Regex.Match(list.Value, "<option selected=""selected"" value=""([^""]*)""")
+            If Not chosen.Success Then chosen = Text.RegularExpressions.Regex.Match(list.Value, "<option value=""([^""]*)""")
+            If chosen.Success Then form(list.Groups(1).Value) = Net.WebUtility.HtmlDecode(chosen.Groups(1).Value)
+        Next
+        form("__EVENTTARGET") = target
+        For Each field In fields
+            Dim parts = field.Split("="c, 2)
+            form(parts(0)) = parts(1)
+        Next
+        Dim response = Me.client.PostAsync(Step2Path, New Net.Http.FormUrlEncodedContent(form)).Result
+        Assert.Equal(Net.HttpStatusCode.OK, response.StatusCode)
+        Me.Html = response.Content.ReadAsStringAsync().Result
+    End Sub
+
     ''' <summary>The texts of a dropdown list's options, in order.</summary>
     Public Function Options(listID As String) As List(Of String)
         Dim list = Text.RegularExpressions.Regex.Match(Me.Html, "<select name=""" & listID & """.*?</select>", Text.RegularExpressions.RegexOptions.Singleline).Value

@@ -31,44 +31,88 @@ Namespace MinoLix.Web.Presenters
             Me.view.Promotions = promotions
         End Sub
 
-        ' The lists, the save and the restore below do not read the database yet: they leave the
-        ' view as it is.
+        ' The dealers taking part in a promotion, for the dealer lists below.
+        Private Const PromotionDealers As String = " FROM Dealers d JOIN PromotionDealers pd ON pd.DealerID = d.DealerID WHERE pd.PromotionID = @p0"
+
+        ''' <summary>
+        ''' Reads a list whose first column is the item's value and whose second is its text.
+        ''' </summary>
+        Private Shared Function ListItems(sql As String, ParamArray values() As Object) As List(Of MinoLix.Web.BusinessObjects.GenericListItem)
+            Dim items As New List(Of MinoLix.Web.BusinessObjects.GenericListItem)
+            For Each row As DataRow In Database.Query(sql, values).Rows
+                items.Add(New MinoLix.Web.BusinessObjects.GenericListItem With {.Value = CStr(row(0)), .Text = CStr(row(1))})
+            Next
+            Return items
+        End Function
+
         Public Sub GetDealerStates(promotionID As Integer)
+            Me.view.DealerStates = ListItems("SELECT DISTINCT d.State AS Value, d.State AS Text" & PromotionDealers & " ORDER BY d.State", promotionID)
         End Sub
 
         Public Sub GetDealerCities(values As MinoLix.Web.BusinessObjects.Step2Values)
+            Me.view.DealerCities = ListItems("SELECT DISTINCT d.City AS Value, d.City AS Text" & PromotionDealers & " AND d.State = @p1 ORDER BY d.City", values.PromotionID, values.DealerState)
         End Sub
 
+        ''' <summary>
+        ''' Lists the dealers of a city whose time in the promotion covers the purchase date.
+        ''' </summary>
         Public Sub GetDealerNames(values As MinoLix.Web.BusinessObjects.Step2Values)
+            Me.view.DealerNames = ListItems("SELECT DISTINCT d.DealerName AS Value, d.DealerName AS Text" & PromotionDealers & " AND d.State = @p1 AND d.City = @p2 AND @p3 BETWEEN pd.StartDate AND pd.EndDate ORDER BY d.DealerName",
+                                            values.PromotionID, values.DealerState, values.DealerCity, values.PurchaseDate.ToString("yyyy-MM-dd"))
         End Sub
 
+        ''' <summary>
+        ''' Lists the locations of one of those dealers, each shown as its street and city.
+        ''' </summary>
         Public Sub GetDealerLocations(values As MinoLix.Web.BusinessObjects.Step2Values)
+            Dim locations As New List(Of MinoLix.Web.BusinessObjects.Dealer)
+            For Each row As DataRow In Database.Query("SELECT d.DealerID, d.Address || ', ' || d.City" & PromotionDealers & " AND d.State = @p1 AND d.City = @p2 AND @p3 BETWEEN pd.StartDate AND pd.EndDate AND d.DealerName = @p4 ORDER BY d.DealerID",
+                                                      values.PromotionID, values.DealerState, values.DealerCity, values.PurchaseDate.ToString("yyyy-MM-dd"), values.DealerName).Rows
+                locations.Add(New MinoLix.Web.BusinessObjects.Dealer With {.DealerID = CInt(row(0)), .DealerDisplay = CStr(row(1))})
+            Next
+            Me.view.DealerLocations = locations
         End Sub
 
         Public Sub GetDealerBrands()
+            Me.view.DealerBrands = ListItems("SELECT BrandID, BrandName FROM Brands ORDER BY BrandName")
         End Sub
 
         Public Sub GetSoccerLeagues(promotionID As Integer)
+            Me.view.SoccerLeagues = ListItems("SELECT LeagueID, LeagueName FROM SoccerLeagues WHERE PromotionID = @p0 ORDER BY LeagueName", promotionID)
         End Sub
 
+        ''' <summary>
+        ''' Lists the promotion's tire models; a model's value is its name.
+        ''' </summary>
         Public Sub GetTireModels(promotionID As Integer)
+            Me.view.TireModels = ListItems("SELECT ModelName AS Value, ModelName AS Text FROM TireModels WHERE PromotionID = @p0 ORDER BY ModelName", promotionID)
         End Sub
 
+        ''' <summary>
+        ''' Lists the promotion's tire models of the brand with the given name.
+        ''' </summary>
         Public Sub GetTireModels(promotionID As Integer, listType As MinoLix.Web.BusinessObjects.GenericListItem.ListType, name As String)
+            Me.view.TireModels = ListItems("SELECT m.ModelName AS Value, m.ModelName AS Text FROM TireModels m JOIN Brands b ON b.BrandID = m.BrandID WHERE m.PromotionID = @p0 AND b.BrandName = @p1 ORDER BY m.ModelName", promotionID, name)
         End Sub
 
         Public Sub GetTireSizes(promotionID As Integer, tireModel As String)
+            Me.view.TireSizes = ListItems("SELECT s.TireSizeID, s.SizeName FROM TireSizes s JOIN TireModels m ON m.ModelName = s.ModelName WHERE m.PromotionID = @p0 AND m.ModelName = @p1 ORDER BY s.SizeName", promotionID, tireModel)
         End Sub
 
         Public Sub GetVehicleYears(promotionID As Integer)
+            Me.view.VehicleYears = ListItems("SELECT DISTINCT YearID AS Value, YearID AS Text FROM Vehicles WHERE PromotionID = @p0 ORDER BY YearID DESC", promotionID)
         End Sub
 
         Public Sub GetVehicleMakes(promotionID As Integer, yearID As Integer)
+            Me.view.VehicleMakes = ListItems("SELECT DISTINCT k.MakeID, k.MakeName FROM Vehicles v JOIN VehicleMakes k ON k.MakeID = v.MakeID WHERE v.PromotionID = @p0 AND v.YearID = @p1 ORDER BY k.MakeName", promotionID, yearID)
         End Sub
 
         Public Sub GetVehicleModels(promotionID As Integer, makeID As Integer, yearID As Integer)
+            Me.view.VehicleModels = ListItems("SELECT VehicleID, ModelName FROM Vehicles WHERE PromotionID = @p0 AND MakeID = @p1 AND YearID = @p2 ORDER BY ModelName", promotionID, makeID, yearID)
         End Sub
 
+        ' The save and the restore below do not read the database yet: they leave the view as it
+        ' is.
         Public Sub SaveData(values As MinoLix.Web.BusinessObjects.Step2Values)
         End Sub
 
