@@ -33,6 +33,8 @@ Namespace MinoLix.Web.Presenters
 
         ' The dealers taking part in a promotion, for the dealer lists below.
         Private Const PromotionDealers As String = " FROM Dealers d JOIN PromotionDealers pd ON pd.DealerID = d.DealerID WHERE pd.PromotionID = @p0"
+        ' Those of them in one state and city whose time in the promotion covers the purchase date.
+        Private Const DealersOnPurchaseDate As String = PromotionDealers & " AND d.State = @p1 AND d.City = @p2 AND @p3 BETWEEN pd.StartDate AND pd.EndDate"
 
         ''' <summary>
         ''' Reads a list whose first column is the item's value and whose second is its text.
@@ -57,7 +59,7 @@ Namespace MinoLix.Web.Presenters
         ''' Lists the dealers of a city whose time in the promotion covers the purchase date.
         ''' </summary>
         Public Sub GetDealerNames(values As MinoLix.Web.BusinessObjects.Step2Values)
-            Me.view.DealerNames = ListItems("SELECT DISTINCT d.DealerName AS Value, d.DealerName AS Text" & PromotionDealers & " AND d.State = @p1 AND d.City = @p2 AND @p3 BETWEEN pd.StartDate AND pd.EndDate ORDER BY d.DealerName",
+            Me.view.DealerNames = ListItems("SELECT DISTINCT d.DealerName AS Value, d.DealerName AS Text" & DealersOnPurchaseDate & " ORDER BY d.DealerName",
                                             values.PromotionID, values.DealerState, values.DealerCity, values.PurchaseDate.ToString("yyyy-MM-dd"))
         End Sub
 
@@ -65,12 +67,9 @@ Namespace MinoLix.Web.Presenters
         ''' Lists the locations of one of those dealers, each shown as its street and city.
         ''' </summary>
         Public Sub GetDealerLocations(values As MinoLix.Web.BusinessObjects.Step2Values)
-            Dim locations As New List(Of MinoLix.Web.BusinessObjects.Dealer)
-            For Each row As DataRow In Database.Query("SELECT d.DealerID, d.Address || ', ' || d.City" & PromotionDealers & " AND d.State = @p1 AND d.City = @p2 AND @p3 BETWEEN pd.StartDate AND pd.EndDate AND d.DealerName = @p4 ORDER BY d.DealerID",
-                                                      values.PromotionID, values.DealerState, values.DealerCity, values.PurchaseDate.ToString("yyyy-MM-dd"), values.DealerName).Rows
-                locations.Add(New MinoLix.Web.BusinessObjects.Dealer With {.DealerID = CInt(row(0)), .DealerDisplay = CStr(row(1))})
-            Next
-            Me.view.DealerLocations = locations
+            Me.view.DealerLocations = ListItems("SELECT d.DealerID, d.Address || ', ' || d.City" & DealersOnPurchaseDate & " AND d.DealerName = @p4 ORDER BY d.DealerID",
+                                                values.PromotionID, values.DealerState, values.DealerCity, values.PurchaseDate.ToString("yyyy-MM-dd"), values.DealerName) _
+                .Select(Function(item) New MinoLix.Web.BusinessObjects.Dealer With {.DealerID = CInt(item.Value), .DealerDisplay = item.Text}).ToList()
         End Sub
 
         Public Sub GetDealerBrands()
