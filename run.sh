@@ -69,7 +69,7 @@ for _ in $(seq 60); do
 done
 
 if [ "$mode" = test ]; then
-    STEP2_URL="http://127.0.0.1:$web_port" dotnet test "$root/tests/Tests.vbproj" -nologo
+    STEP2_URL="http://127.0.0.1:$web_port" STEP2_MAIL_LOG="$run/mail.log" dotnet test "$root/tests/Tests.vbproj" -nologo
 else
     echo "serving $url (sign in at http://127.0.0.1:$web_port/mobile/Obsalia/Login.aspx); Ctrl-C stops"
     wait

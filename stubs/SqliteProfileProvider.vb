@@ -32,6 +32,9 @@ Public Class SqliteProfileProvider
     Public Overrides Function GetPropertyValues(context As SettingsContext, collection As SettingsPropertyCollection) As SettingsPropertyValueCollection
         Dim values As New SettingsPropertyValueCollection()
         For Each settingsProperty As SettingsProperty In collection
+            ' Mono serializes a provider-specific value (the default for the inherited profile's
+            ' properties) as nothing, so such a value is kept as text.
+            If settingsProperty.SerializeAs = SettingsSerializeAs.ProviderSpecific Then settingsProperty.SerializeAs = SettingsSerializeAs.String
             values.Add(New SettingsPropertyValue(settingsProperty))
         Next
         Using connection = Me.OpenConnection(), command = connection.CreateCommand()

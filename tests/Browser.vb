@@ -30,9 +30,10 @@ Public Class Browser
     ''' <summary>
     ''' Posts the last page's form back to step 2 as a browser does: its hidden and text fields,
     ''' checked radio buttons and each list's selected (else first) option, with __EVENTTARGET set
-    ''' to target and the given "name=value" fields put over them.
+    ''' to target and the given "name=value" fields put over them. The answer is the page or a
+    ''' redirect.
     ''' </summary>
-    Public Sub PostBack(target As String, ParamArray fields() As String)
+    Public Function PostBack(target As String, ParamArray fields() As String) As Net.Http.HttpResponseMessage
         Dim form As New Dictionary(Of String, String)
         For Each input As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(Me.Html, "<input [^>]*>")
             Dim attributes = Text.RegularExpressions.Regex.Matches(input.Value, "(\w+)=""([^""]*)""").ToDictionary(Function(a) a.Groups(1).Value, Function(a) Net.WebUtility.HtmlDecode(a.Groups(2).Value))
@@ -51,9 +52,22 @@ Public Class Browser
             form(parts(0)) = parts(1)
         Next
         Dim response = Me.client.PostAsync(Step2Path, New Net.Http.FormUrlEncodedContent(form)).Result
-        Assert.Equal(Net.HttpStatusCode.OK, response.StatusCode)
+        Assert.Contains(response.StatusCode, {Net.HttpStatusCode.OK, Net.HttpStatusCode.Found})
         Me.Html = response.Content.ReadAsStringAsync().Result
-    End Sub
+        Return response
+    End Function
+
+    ''' <summary>The text of a dropdown list's selected option, else Nothing.</summary>
+    Public Function Selected(listID As String) As String
+        Dim list = Text.RegularExpressions.Regex.Match(Me.Html, "<select name=""" & listID & """.*?</select>", Text.RegularExpressions.RegexOptions.Singleline).Value
+        Dim chosen = Text.RegularExpressions.Regex.Match(list, "<option selected=""selected""[^>]*>([^<]*)</option>")
+        Return If(chosen.Success, Net.WebUtility.HtmlDecode(chosen.Groups(1).Value), Nothing)
+    End Function
+
+    ''' <summary>The value of a text box.</summary>
+    Public Function TextBox(id As String) As String
+        Return Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(Me.Html, "value=""([^""]*)"" name=""" & id & """").Groups(1).Value)
+    End Function
 
     ''' <summary>The texts of a dropdown list's options, in order.</summary>
     Public Function Options(listID As String) As List(Of String)

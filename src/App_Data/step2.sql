@@ -23,7 +23,10 @@ CREATE TABLE Profiles (
     PRIMARY KEY (UserName, PropertyName)
 );
 
-INSERT INTO Users (UserID, LoginName, UniqueIdentifierID) VALUES (1, 'testuser', 5001);
+INSERT INTO Users (UserID, LoginName, UniqueIdentifierID) VALUES
+    (1, 'testuser', 5001),
+    (2, 'cartuser', 5002),
+    (3, 'socceruser', 5003);
 
 INSERT INTO Promotions (PromotionID, PromotionName, SiteID, StatusID) VALUES
     (1, 'Spring Tire Rebate', 2, 1),
@@ -134,3 +137,28 @@ INSERT INTO Vehicles (VehicleID, PromotionID, YearID, MakeID, ModelName) VALUES
     (6, 1, 2025, 2, 'CR-V');
 INSERT INTO Vehicles (PromotionID, YearID, MakeID, ModelName)
     SELECT 2, YearID, MakeID, ModelName FROM Vehicles WHERE YearID >= 2024;
+
+-- The choices saved by step 2, one cart per submission; a cart belongs to a known user.
+CREATE TABLE Carts (
+    CartID INTEGER PRIMARY KEY,
+    UserID INTEGER NOT NULL REFERENCES Users (UserID),
+    IdentifierID INTEGER,
+    PromotionID INTEGER NOT NULL,
+    DealerState TEXT,
+    DealerCity TEXT,
+    DealerName TEXT,
+    DealerID INTEGER,
+    DealerNameOther TEXT,
+    InvoiceNumber TEXT,
+    PurchaseDate DATETIME,
+    TireSizeID INTEGER,
+    TireModel TEXT,
+    TireModelOther TEXT,
+    TireSizeOther TEXT,
+    VehicleYearID INTEGER,
+    VehicleMakeID INTEGER,
+    VehicleModelID INTEGER,
+    BrandID INTEGER,
+    SoccerLeagueID INTEGER,
+    SoccerRebateCode TEXT
+);

@@ -110,12 +110,48 @@ Namespace MinoLix.Web.Presenters
             Me.view.VehicleModels = ListItems("SELECT VehicleID, ModelName FROM Vehicles WHERE PromotionID = @p0 AND MakeID = @p1 AND YearID = @p2 ORDER BY ModelName", promotionID, makeID, yearID)
         End Sub
 
-        ' The save and the restore below do not read the database yet: they leave the view as it
-        ' is.
+        ' The cart's columns besides CartID, each named as the Step2Values property that it holds.
+        Private Shared ReadOnly CartColumns() As String = {"UserID", "IdentifierID", "PromotionID", "DealerState", "DealerCity", "DealerName", "DealerID", "DealerNameOther", "InvoiceNumber", "PurchaseDate",
+                                                           "TireSizeID", "TireModel", "TireModelOther", "TireSizeOther", "VehicleYearID", "VehicleMakeID", "VehicleModelID", "BrandID", "SoccerLeagueID", "SoccerRebateCode"}
+
+        ''' <summary>
+        ''' Saves the values as a new cart, or over the cart that values.CartID names when it is
+        ''' above 0, and hands the cart's ID to the view. A save the database refuses leaves
+        ''' SaveCartID unset.
+        ''' </summary>
         Public Sub SaveData(values As MinoLix.Web.BusinessObjects.Step2Values)
+            Dim sql = "INSERT OR REPLACE INTO Carts (CartID, " & String.Join(", ", CartColumns) & ") VALUES (NULLIF(@p0, 0)" &
+                      String.Concat(CartColumns.Select(Function(column, index) ", @p" & (index + 1))) & "); SELECT last_insert_rowid()"
+            Dim parameters = {CObj(values.CartID)}.Concat(CartColumns.Select(Function(column) CallByName(values, column, CallType.Get))).ToArray()
+            Try
+                Me.view.SaveCartID = CInt(Database.Query(sql, parameters).Rows(0)(0))
+            Catch refused As Common.DbException
+            End Try
         End Sub
 
+        ''' <summary>
+        ''' Binds the lists that the saved cart's choices belong to and hands the cart to the view.
+        ''' When promotionID is above 0 and the cart was saved for another promotion, the view gets
+        ''' empty values.
+        ''' </summary>
         Public Sub LoadSavedData(promotionID As Integer, cartID As Integer)
+            Dim values As New MinoLix.Web.BusinessObjects.Step2Values
+            Dim rows = Database.Query("SELECT * FROM Carts WHERE CartID = @p0", cartID).Rows
+            If rows.Count > 0 AndAlso (promotionID <= 0 OrElse CInt(rows(0)("PromotionID")) = promotionID) Then
+                values.CartID = cartID
+                For Each column In CartColumns
+                    CallByName(values, column, CallType.Let, rows(0)(column))
+                Next
+                Me.GetDealerCities(values)
+                Me.GetDealerNames(values)
+                Me.GetDealerLocations(values)
+                Me.GetTireSizes(values.PromotionID, values.TireModel)
+                Me.GetVehicleMakes(values.PromotionID, values.VehicleYearID)
+                Me.GetVehicleModels(values.PromotionID, values.VehicleMakeID, values.VehicleYearID)
+                Me.GetDealerBrands()
+                Me.GetSoccerLeagues(values.PromotionID)
+            End If
+            Me.view.SavedData = values
         End Sub
     End Class
 

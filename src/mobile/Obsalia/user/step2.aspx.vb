@@ -349,12 +349,6 @@ Public Class mobile_Obsalia_user_step2
         Me.step2Presenter.GetDealerStates(Me.PromotionID)
         Me.step2Presenter.GetVehicleYears(Me.PromotionID)
 
-        ' Saved selections are reloaded only when the profile already holds a cart and a real
-        ' promotion is chosen.
-        If Me.Profile.CartID > 0 AndAlso Me.PromotionID > 0 Then
-            Me.step2Presenter.LoadSavedData(Me.PromotionID, Me.Profile.CartID)
-        End If
-
         ' The soccer flow is chosen from the promotion's display text. Renaming a promotion
         ' changes which fields appear and what is passed to step 3.
         If Me.ddlPromotion.SelectedItem.Text.ToLower.Contains("obsalia") AndAlso Me.ddlPromotion.SelectedItem.Text.ToLower().Contains("soccer") Then
@@ -388,6 +382,12 @@ Public Class mobile_Obsalia_user_step2
 
             Me.step2Presenter.GetTireModels(Me.PromotionID)
 
+        End If
+
+        ' Saved selections are reloaded only when the profile already holds a cart and a real
+        ' promotion is chosen, after the lists above are bound so that they keep the saved choices.
+        If Me.Profile.CartID > 0 AndAlso Me.PromotionID > 0 Then
+            Me.step2Presenter.LoadSavedData(Me.PromotionID, Me.Profile.CartID)
         End If
 
     End Sub
@@ -805,7 +805,7 @@ Public Class mobile_Obsalia_user_step2
         Me.rblDealerLocation.SelectedValue = selections.DealerID
 
         If Me.ddlPromotion.SelectedItem.Text.ToLower.Contains("obsalia") AndAlso Me.ddlPromotion.SelectedItem.Text.ToLower().Contains("soccer") Then
-            Me.ddlTireBrand.SelectedValue = selections.TireModel
+            Me.ddlTireBrand.SelectedValue = selections.BrandID
             Me.step2Presenter.GetTireModels(Me.PromotionID, MinoLix.Web.BusinessObjects.GenericListItem.ListType.Brand, Me.ddlTireBrand.SelectedItem.Text)
         Else
             Me.step2Presenter.GetTireModels(Me.PromotionID)
