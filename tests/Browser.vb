@@ -57,10 +57,14 @@ Public Class Browser
         Return response
     End Function
 
+    ''' <summary>The HTML of a dropdown list, or "" when the page has none.</summary>
+    Private Function ListHtml(listID As String) As String
+        Return Text.RegularExpressions.Regex.Match(Me.Html, "<select name=""" & listID & """.*?</select>", Text.RegularExpressions.RegexOptions.Singleline).Value
+    End Function
+
     ''' <summary>The text of a dropdown list's selected option, else Nothing.</summary>
     Public Function Selected(listID As String) As String
-        Dim list = Text.RegularExpressions.Regex.Match(Me.Html, "<select name=""" & listID & """.*?</select>", Text.RegularExpressions.RegexOptions.Singleline).Value
-        Dim chosen = Text.RegularExpressions.Regex.Match(list, "<option selected=""selected""[^>]*>([^<]*)</option>")
+        Dim chosen = Text.RegularExpressions.Regex.Match(Me.ListHtml(listID), "<option selected=""selected""[^>]*>([^<]*)</option>")
         Return If(chosen.Success, Net.WebUtility.HtmlDecode(chosen.Groups(1).Value), Nothing)
     End Function
 
@@ -71,7 +75,6 @@ Public Class Browser
 
     ''' <summary>The texts of a dropdown list's options, in order.</summary>
     Public Function Options(listID As String) As List(Of String)
-        Dim list = Text.RegularExpressions.Regex.Match(Me.Html, "<select name=""" & listID & """.*?</select>", Text.RegularExpressions.RegexOptions.Singleline).Value
-        Return Text.RegularExpressions.Regex.Matches(list, "<option[^>]*>([^<]*)</option>").Select(Function(m) Net.WebUtility.HtmlDecode(m.Groups(1).Value)).ToList()
+        Return Text.RegularExpressions.Regex.Matches(Me.ListHtml(listID), "<option[^>]*>([^<]*)</option>").Select(Function(m) Net.WebUtility.HtmlDecode(m.Groups(1).Value)).ToList()
     End Function
 End Class
