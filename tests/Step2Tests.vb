@@ -35,6 +35,10 @@ Public Class Step2Tests
         Assert.Equal({"Soccer League", "Central Youth Soccer", "Valley Soccer Club"}, page.Options("ddlSoccerLeague"))
         Assert.Equal({"*Tire Brand", "Obsalia", "Trailstar"}, page.Options("ddlTireBrand"))
         Assert.Contains("id=""trRebateCode""", page.Html)
+
+        ' The placeholder chosen again stands for no promotion, whose lists are empty.
+        page.PostBack("ddlPromotion", "ddlPromotion=")
+        Assert.Equal({"*Dealer State"}, page.Options("ddlDealerState"))
     End Sub
 
     <Fact>
@@ -146,7 +150,8 @@ Public Class Step2Tests
         Assert.Contains(">Validation Error<", page.Html)
         Assert.Contains(">2 error(s) found.", page.Html)
         Assert.Contains("'Date of purchase' is a required entry.", page.Html)
-        Assert.Contains("There are multiple locations for this dealer.", page.Html)
+        ' No dealer chosen, so no location listed.
+        Assert.Contains("'Dealer' is a required selection.", page.Html)
 
         For Each mistake In {("2026-01-05", "'Date of purchase' is not a valid date."),
                              (Date.Today.AddDays(3).ToString("M/d/yyyy", Globalization.CultureInfo.InvariantCulture), "'Date of purchase' cannot be in the future."),

@@ -270,7 +270,7 @@ Public Class mobile_Obsalia_user_step2
                 ' This uses the same text test as the promotion change handler. Soccer promotions
                 ' carry the rebate code, league and brand to step 3 in the query string.
                 If Me.ddlPromotion.SelectedItem.Text.ToLower.Contains("obsalia") AndAlso Me.ddlPromotion.SelectedItem.Text.ToLower().Contains("soccer") Then
-                    Me.Response.Redirect("step3.aspx?scr=1&rbc=" & Me.txtRebateCode.Text.Trim() & "&slid=" & Me.ddlSoccerLeague.SelectedValue & "&tbid=" & Me.ddlTireBrand.SelectedValue)
+                    Me.Response.Redirect("step3.aspx?scr=1&rbc=" & Server.UrlEncode(Me.txtRebateCode.Text.Trim()) & "&slid=" & Me.ddlSoccerLeague.SelectedValue & "&tbid=" & Me.ddlTireBrand.SelectedValue)
                     Web.HttpContext.Current.ApplicationInstance.CompleteRequest()
                 Else
                     Me.Response.Redirect("step3.aspx")
@@ -345,7 +345,7 @@ Public Class mobile_Obsalia_user_step2
     End Sub
     'Event Handler for ddlPromotion_OnSelectedIndexChanged, loads the Step2 data
     Protected Sub ddlPromotion_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ddlPromotion.SelectedIndexChanged
-        Me.PromotionID = Integer.Parse(Me.ddlPromotion.SelectedValue)
+        Integer.TryParse(Me.ddlPromotion.SelectedValue, Me.PromotionID)
         Me.step2Presenter.GetDealerStates(Me.PromotionID)
         Me.step2Presenter.GetVehicleYears(Me.PromotionID)
 
@@ -670,7 +670,7 @@ Public Class mobile_Obsalia_user_step2
         ' rblDealerLocation. An unpicked location always counts as exactly one error; only the
         ' wording depends on how many locations are listed.
         If Me.rblDealerLocation.SelectedIndex = -1 Then
-            If Me.rblDealerLocation.Items.Count = 1 Then
+            If Me.rblDealerLocation.Items.Count <= 1 Then
                 errorBuilder.Append("'Dealer'").Append(" is a required selection.<br />")
             Else
                 errorBuilder.Append("There are multiple locations for this dealer. Please choose the location of the dealer where your tire purchase was made.")
@@ -846,7 +846,7 @@ Public Class mobile_Obsalia_user_step2
         If Me.ddlPromotion.SelectedItem.Text.ToLower().Contains("soccer") And selections.SoccerLeagueID > 0 Then
 
             Me.ddlSoccerLeague.SelectedValue = selections.SoccerLeagueID
-            Me.ddlTireModel.SelectedValue = selections.TireModelOther
+            Me.ddlTireModel.SelectedValue = selections.TireModel
         End If
         Me.txtRebateCode.Text = selections.SoccerRebateCode
 
