@@ -152,7 +152,7 @@ Public Class mobile_Obsalia_user_step2
             ' neither present the result is 0, so callers must treat 0 as "no promotion".
             Me._promotionID = Nothing
             If Me.ViewState("PromotionID") IsNot Nothing Then
-                Me._promotionID = Integer.Parse(CStr(Me.ViewState("PromotionID")))
+                Me._promotionID = CInt(Me.ViewState("PromotionID"))
             End If
             If Me.ddlPromotion.SelectedItem IsNot Nothing AndAlso Me.ddlPromotion.SelectedIndex > 0 Then
                 Me._promotionID = Me.ddlPromotion.SelectedValue
@@ -161,8 +161,6 @@ Public Class mobile_Obsalia_user_step2
         End Get
         Set(ByVal value As Integer)
             Me._promotionID = value
-            ' The value is stored as an Integer; the getter reads it back through CStr and
-            ' Integer.Parse.
             Me.ViewState("PromotionID") = value
         End Set
     End Property
@@ -193,8 +191,8 @@ Public Class mobile_Obsalia_user_step2
 #Region "Page Event Handlers"
     Protected Sub User_Step2_Init(sender As Object, e As EventArgs) Handles Me.Init
         'Active this Presenter class for only this view-page
-        Me.membershipPresenter = New MinoLix.Web.Presenters.MembershipPresenter((Me))
-        Me.step2Presenter = New MinoLix.Web.Presenters.Step2Presenter((Me))
+        Me.membershipPresenter = New MinoLix.Web.Presenters.MembershipPresenter(Me)
+        Me.step2Presenter = New MinoLix.Web.Presenters.Step2Presenter(Me)
     End Sub
     Protected Sub User_Step2_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' The site name is stored URL-encoded in configuration and decoded before the fixed title
@@ -706,7 +704,7 @@ Public Class mobile_Obsalia_user_step2
         Me.step2Presenter.GetPromotions(2, 1)
         Me.step2Presenter.GetUniqueIdentifierID(Me.UserID)
         If Me.Profile.CartID > 0 Then
-            Me.CartID = Integer.Parse(Me.Profile.CartID)
+            Me.CartID = Me.Profile.CartID
             Me.step2Presenter.LoadSavedData(Me.PromotionID, Me.Profile.CartID)
 
         End If
