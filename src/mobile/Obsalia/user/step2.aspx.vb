@@ -821,8 +821,7 @@ Public Class mobile_Obsalia_user_step2
             If Me.ddlTireModel.SelectedIndex >= 0 Then
                 Me.ddlTireModel.Items(Me.ddlTireModel.SelectedIndex).Selected = False
             End If
-            Dim tireModel = Me.ddlTireModel.Items.FindByText(selections.TireModelOther)
-            tireModel.Selected = True
+            tireModelSelection.Selected = True
         End If
 
 
@@ -833,8 +832,7 @@ Public Class mobile_Obsalia_user_step2
             If Me.ddlTireSize.SelectedIndex >= 0 Then
                 Me.ddlTireSize.Items(Me.ddlTireSize.SelectedIndex).Selected = False
             End If
-            Dim tireSize = Me.ddlTireSize.Items.FindByText(selections.TireSizeOther)
-            tireSize.Selected = True
+            tireSizeSelection.Selected = True
         End If
 
         Me.ddlYear.SelectedValue = selections.VehicleYearID
