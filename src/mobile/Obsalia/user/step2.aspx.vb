@@ -908,20 +908,18 @@ Public Class mobile_Obsalia_user_step2
     ''' The year is written to the trace before the presenter call so a failed lookup can be tied to
     ''' its input.
     ''' </summary>
-    Protected Sub LoadVehicleMakeData(ByVal yearD As Integer)
-        Dim logData As String = String.Empty
-        logData = "yearD=" & yearD.ToString()
+    Protected Sub LoadVehicleMakeData(ByVal yearID As Integer)
+        Dim logData As String = "yearID=" & yearID.ToString()
         Diagnostics.CurrentContext.AddTraceInfo(Me.GetType().Name, "LoadVehicleMakeData", logData)
 
-        Me.step2Presenter.GetVehicleMakes(Me.PromotionID, yearD)
+        Me.step2Presenter.GetVehicleMakes(Me.PromotionID, yearID)
 
     End Sub
     ''' <summary>
     ''' All three lookup keys are traced together in a "name=value;" list before the call.
     ''' </summary>
     Protected Sub LoadVehicleModelData(ByVal promotionID As Integer, ByVal makeID As Integer, ByVal yearID As Integer)
-        Dim logData As String = String.Empty
-        logData = "promotionID=" & promotionID.ToString()
+        Dim logData As String = "promotionID=" & promotionID.ToString()
         logData &= ";makeID=" & makeID.ToString()
         logData &= ";yearID=" & yearID.ToString()
         Diagnostics.CurrentContext.AddTraceInfo(Me.GetType().Name, "LoadVehicleModelData", logData)
